@@ -237,11 +237,12 @@ Public Class F100_CreateTable
         End If
     End Sub
     Private Sub grdView_RowsAdded(ByVal sender As Object _
-            , ByVal e As DataGridViewRowsAddedEventArgs) _
-            Handles grdView.RowsAdded
+            , ByVal e As EventArgs) _
+            Handles grdView.RowsAdded, grdView.UserAddedRow
 
         ' The row at Count - 2 is the last row before the new-row placeholder. clmType has no item
-        ' list of its own, so each new row's type cell gets its choices here.
+        ' list of its own, so each new row's type cell gets its choices here. Mono raises only
+        ' UserAddedRow for a row the user adds, .NET both, so a cell that has its choices is left.
         Dim ct As Integer = grdView.Rows.Count
         If 1 < ct Then
             Dim drw As DataGridViewRow = grdView.Rows(grdView.Rows.Count - 2)
@@ -673,6 +674,7 @@ DONE:
 
         ' vcell must be a combo cell; DirectCast throws for any other cell type.
         cel = DirectCast(vcell, DataGridViewComboBoxCell)
+        If 0 < cel.Items.Count Then Exit Sub
         For i As Integer = 0 To TYPCOL.Length - 1
             cel.Items.Add(TYPCOL(i))
         Next
