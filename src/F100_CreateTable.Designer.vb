@@ -82,7 +82,6 @@ Partial Class F100_CreateTable
         Me.clmSize.DefaultCellStyle = DataGridViewCellStyle6
         Me.clmSize.HeaderText = "Size"
         Me.clmSize.Name = "clmSize"
-        Me.clmSize.ReadOnly = True
         '
         'clmUniq
         '
