@@ -77,6 +77,7 @@ Partial Class F121_Post2
         '
         'lbxTable
         '
+        Me.lbxTable.BackColor = System.Drawing.SystemColors.Window
         Me.lbxTable.ItemHeight = 16
         Me.lbxTable.Location = New System.Drawing.Point(19, 38)
         Me.lbxTable.Name = "lbxTable"
@@ -85,6 +86,7 @@ Partial Class F121_Post2
         '
         'lbxField
         '
+        Me.lbxField.BackColor = System.Drawing.SystemColors.Window
         Me.lbxField.CheckOnClick = True
         Me.lbxField.Location = New System.Drawing.Point(345, 38)
         Me.lbxField.Name = "lbxField"
