@@ -14,6 +14,15 @@ Public Class TableReadTests
         Return r
     End Function
 
+    ''' <summary>Opens F110 and reads with the SQL it builds at first.</summary>
+    Private Shared Sub ReadWithDefaults()
+        Ui.Run(Sub()
+                   Dim r As F110_TableRead = Open()
+                   Ui.Click(r, "btnRead")
+                   r.Close()
+               End Sub)
+    End Sub
+
     ''' <summary>Waits for the viewer to finish loading, reads what it shows, then closes it.</summary>
     Private Shared Sub OnViewer(ByVal read As Action(Of F111_TableView))
         Ui.Handlers.Add(Function(f)
@@ -90,11 +99,7 @@ Public Class TableReadTests
                                      End Function)
                      Ui.Click(v, "btnSave")
                  End Sub)
-        Ui.Run(Sub()
-                   Dim r As F110_TableRead = Open()
-                   Ui.Click(r, "btnRead")
-                   r.Close()
-               End Sub)
+        ReadWithDefaults()
         Assert.Equal({"1|apple", "2|pear", "3|plum"}, shown)
         Assert.Equal("フィールド数：2 レコード数：3 ITEM", labels)
         Assert.Equal("ITEM.xls", proposed)
@@ -113,11 +118,7 @@ Public Class TableReadTests
         For Each answers As DialogResult() In {New DialogResult() {DialogResult.OK}, New DialogResult() {DialogResult.Cancel, DialogResult.OK}, New DialogResult() {DialogResult.Cancel, DialogResult.Cancel}}
             For Each a In answers : Ui.Answers.Enqueue(a) : Next
             OnViewer(Sub(v) records.Add(v.lblRecord.Text & " " & Ui.Ctl(Of DataGridView)(v, "grdView").Rows.Count))
-            Ui.Run(Sub()
-                       Dim r As F110_TableRead = Open()
-                       Ui.Click(r, "btnRead")
-                       r.Close()
-                   End Sub)
+            ReadWithDefaults()
         Next
         Assert.Equal({"レコード数：5000 5000", "レコード数：5002 5002"}, records)
         Dim ask As String = "データ数が 5002件と多いので、5000件に絞って読み出しますが、よろしいですか？"
@@ -134,11 +135,7 @@ Public Class TableReadTests
                             Return True
                         End Function)
         OnViewer(Sub(v) state = aborted & " " & v.btnSave.Enabled & " " & v.lblTable.Text)
-        Ui.Run(Sub()
-                   Dim r As F110_TableRead = Open()
-                   Ui.Click(r, "btnRead")
-                   r.Close()
-               End Sub)
+        ReadWithDefaults()
         Assert.Equal("True False ", state)
     End Sub
 End Class

@@ -47,7 +47,7 @@ Public Module Ui
         Messages.Clear() : Answers.Clear() : Handlers.Clear()
         Run(Sub()
                 For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
-                    If f IsNot _pump Then f.Dispose()
+                    f.Dispose()
                 Next
             End Sub)
         IO.File.Delete(Db.Oracle) : IO.File.Delete(NorneTix.CC.AccessOP)
