@@ -414,7 +414,7 @@ DONE:
                         End With
                         ' Any column that fails its check empties the whole list, and
                         ' btnCreate_Click stops on the empty list.
-                        If Not CheckSColumn(lst.Count, sclm) Then
+                        If Not CheckSColumn(i, sclm) Then
                             lst.Clear() : Return lst
                         End If
                         lst.Add(sclm)
@@ -535,8 +535,9 @@ DONE:
         Dim bln As Boolean = True
 
         ' Accepted forms are "p" with p not 0, or "p,s" with p greater than s. "10,2" passes,
-        ' while "2,2", "0" and "1,2,3" fail.
+        ' while "2,2", "0", "1,2,3" and a "p,s" beyond Int32 fail.
         Dim sz() As String = sizeval.Split(New Char() {","c})
+        Dim p As Integer, s As Integer
 
         If sz.Length = 1 Then
 
@@ -551,7 +552,7 @@ DONE:
 
                 bln = False
 
-            ElseIf CInt(Integer.Parse(sz(0))) <= CInt(Integer.Parse(sz(1))) Then
+            ElseIf Not Integer.TryParse(sz(0), p) OrElse Not Integer.TryParse(sz(1), s) OrElse p <= s Then
                 bln = False
             End If
 

@@ -43,8 +43,8 @@ Public Class F110_TableRead
     ''' テーブル、読出し列、検索条件等に従ってレコードを読み出す
     ''' </summary>
     Private Sub btnRead_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnRead.Click
-        ' A table must be selected here, because SelectedItem is Nothing otherwise.
-        Dim tbn As String = Me.lbxTable.SelectedItem.ToString
+        ' SelectedItem is Nothing when the schema has no tables; the viewer then gets an empty name.
+        Dim tbn As String = CC.NullCheck(Me.lbxTable.SelectedItem)
         Dim sql As String = Me.txtSQL.Text.Trim
 
         If sql.Length = 0 Then
@@ -144,6 +144,8 @@ Public Class F110_TableRead
                     If e.NewValue = CheckState.Checked Then Me.lbxField.SetItemChecked(0, False)
             End Select
         End If
+        ' The new check state is applied after this event, so the SQL is rebuilt afterwards.
+        Me.BeginInvoke(New MethodInvoker(AddressOf PutSQL))
 
     End Sub
 
@@ -152,8 +154,6 @@ Public Class F110_TableRead
     ''' </summary>
     Private Sub lbxField_SIChanged(ByVal sender As Object, ByVal e As EventArgs) Handles lbxField.SelectedIndexChanged
 
-        ' The SQL is rebuilt on selection change because ItemCheck fires before the new check
-        ' state is applied.
         PutSQL()
 
     End Sub
@@ -242,8 +242,8 @@ Public Class F110_TableRead
         Dim DataCount As Integer = vcount
 
         Using cn As New OracleConnection(Me._cnst)
-            cn.Open()
             Try
+                cn.Open()
                 Using cmd As New OracleCommand(vsql, cn)
 
                     Dim reader As OracleDataReader = cmd.ExecuteReader

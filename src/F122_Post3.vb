@@ -45,7 +45,10 @@ Public Class F122_Post3
         Try
             Post()
         Catch ex As Exception
+            lblMsg.Text = "メッセージ ："
+            Me.Cursor = Cursors.Default
             CC.ShowMsg(ex.Message, "EXC")
+            btnPost.Enabled = True
         End Try
     End Sub
 
@@ -231,59 +234,136 @@ Public Class F122_Post3
         wSrc = wSrc.Substring(0, wSrc.Length - 1)
 
         Dim cnA As New OleDbConnection(CC.PreCnStAc & CC.AccessOP)
-        cnA.Open()
+        Dim drA As OleDbDataReader = Nothing
+        Dim cn As OracleConnection = Nothing
+        Try
+            cnA.Open()
 
-        '   TF120:Access(Local)SELECT用データリーダー取得
-        Dim cmdA As New OleDbCommand("SELECT " & wSrc & " FROM TF120", cnA)
-        Dim drA As OleDbDataReader = cmdA.ExecuteReader
-        ' Step for the 10% progress messages. Convert.ToInt32 rounds half to even: 100 rows gives
-        ' 10, 15 rows gives 2, and 5 rows gives 0, which is raised to 1.
-        dl = Convert.ToInt32(_record / 10)
-        If dl < 1 Then dl = 1
+            '   TF120:Access(Local)SELECT用データリーダー取得
+            Dim cmdA As New OleDbCommand("SELECT " & wSrc & " FROM TF120", cnA)
+            drA = cmdA.ExecuteReader
+            ' Step for the 10% progress messages, rounded up so they stay within 100%: 100 rows gives
+            ' 10, 14 rows gives 2, and 0 rows gives 0, which is raised to 1.
+            dl = CInt(Math.Ceiling(_record / 10))
+            If dl < 1 Then dl = 1
 
-        '   転記先(Oracle)接続
-        Dim cn As New OracleConnection(_cnst)
-        cn.Open()
+            '   転記先(Oracle)接続
+            cn = New OracleConnection(_cnst)
+            cn.Open()
 
-        '   転記先テーブルのフィールドタイプ配列作成
-        '       先頭1レコードを SELECT して取得
-        Dim type(cntSlct - 1) As String
-        ' Only the column metadata is needed. The columns come back in wField order, so type(i)
-        ' lines up with source column i and parameter i.
-        Dim sql As String = "SELECT " & wField & " FROM " & CC.ToTable120 & " WHERE ROWNUM <= 1"
-        Using cmd As New OracleCommand(sql, cn)
-            Using dr As OracleDataReader = cmd.ExecuteReader
-                For i As Integer = 0 To cntSlct - 1
-                    wColName = dr.GetFieldType(i).ToString             'フィールドタイプ名取得
-                    If wColName.ToLower = "system.byte[]" Then      'BIN フィールド
-                        type(i) = "BIN"
-                    Else                                            'INT  DEC  CHR DAT TIM 
-                        ' Maps the CLR type name to a three-letter code by taking characters 7 to
-                        ' 9, for example "System.Decimal" gives "DEC" and "System.DateTime" gives
-                        ' "DAT". A string column gives "STR", which falls to Case Else below.
-                        type(i) = wColName.Substring(7, 3).ToUpper
-                    End If
-                Next
-                dr.Close()
+            '   転記先テーブルのフィールドタイプ配列作成
+            '       先頭1レコードを SELECT して取得
+            Dim type(cntSlct - 1) As String
+            ' Only the column metadata is needed. The columns come back in wField order, so type(i)
+            ' lines up with source column i and parameter i.
+            Dim sql As String = "SELECT " & wField & " FROM " & CC.ToTable120 & " WHERE ROWNUM <= 1"
+            Using cmd As New OracleCommand(sql, cn)
+                Using dr As OracleDataReader = cmd.ExecuteReader
+                    For i As Integer = 0 To cntSlct - 1
+                        wColName = dr.GetFieldType(i).ToString             'フィールドタイプ名取得
+                        If wColName.ToLower = "system.byte[]" Then      'BIN フィールド
+                            type(i) = "BIN"
+                        Else                                            'INT  DEC  CHR DAT TIM 
+                            ' Maps the CLR type name to a three-letter code by taking characters 7 to
+                            ' 9, for example "System.Decimal" gives "DEC" and "System.DateTime" gives
+                            ' "DAT". A string column gives "STR", which falls to Case Else below.
+                            type(i) = wColName.Substring(7, 3).ToUpper
+                        End If
+                    Next
+                    dr.Close()
+                End Using
             End Using
-        End Using
 
-        '   トランザクション開始
-        Dim tran As OracleTransaction = cn.BeginTransaction   '   トランザクション定義
+            '   トランザクション開始
+            Dim tran As OracleTransaction = cn.BeginTransaction   '   トランザクション定義
 
-        '   「現在のデータを削除して転記」チェック時にテーブルの全データを削除（トランザクション対象）
-        If rdoReplace.Checked Then
-            '   転記先テーブルの全件 DELETE
-            Dim cmd As New OracleCommand("DELETE FROM " & CC.ToTable120, cn)
-            Using cmd
-                ' The DELETE runs inside the same transaction as the INSERTs, so a failed INSERT
-                ' also restores the deleted rows.
+            '   「現在のデータを削除して転記」チェック時にテーブルの全データを削除（トランザクション対象）
+            If rdoReplace.Checked Then
+                '   転記先テーブルの全件 DELETE
+                Dim cmd As New OracleCommand("DELETE FROM " & CC.ToTable120, cn)
+                Using cmd
+                    ' The DELETE runs inside the same transaction as the INSERTs, so a failed INSERT
+                    ' also restores the deleted rows.
+                    cmd.Transaction = tran              '   トランザクション取込
+                    Try
+                        cmd.ExecuteNonQuery()
+                    Catch myException As Exception
+                        ' Closes the source reader and connection, then rolls back and closes the
+                        ' destination before the message is shown.
+                        drA.Close()
+                        drA = Nothing
+                        cnA.Close()
+                        cnA = Nothing
+                        tran.Rollback()                         '   ロールバック
+                        cn.Close()
+                        cn = Nothing
+                        lblMsg.Text = "メッセージ ："
+                        Application.DoEvents()
+                        Me.Cursor = Cursors.Default
+                        CC.ShowMsg(myException.Message, "EXC")
+                        btnPost.Enabled = True
+                        Exit Sub
+                    End Try
+                End Using
+            End If
+
+            '   INSERT INTO 転記先テーブル
+            Dim strInsert As String = "INSERT INTO " & CC.ToTable120 & " (" & wField & ") VALUES ("
+            Dim s As String
+            For i As Integer = 0 To cntSlct - 1
+                ' The name must match the one built when the parameters are added below. The colon
+                ' appears only in the SQL text.
+                s = ":p_" & CC.PadLeft0(i.ToString, 3)
+                strInsert &= s & ","
+            Next
+            strInsert = strInsert.Substring(0, strInsert.Length - 1)
+            strInsert &= ")"
+
+            Dim co As Integer = 1
+            ' co is the 1-based row number, used in the error message and the progress step.
+            Do Until drA.Read = False
+                Dim cmd As New OracleCommand(strInsert, cn)
+                '   パラメータ追加
+                Dim prmName As String
+                For i As Integer = 0 To cntSlct - 1
+                    ' Same name as in strInsert, without the colon.
+                    prmName = "p_" & CC.PadLeft0(i.ToString, 3)
+                    ' NULL is passed straight through before any type conversion.
+                    If drA.IsDBNull(i) Then         'NULL
+                        cmd.Parameters.AddWithValue(prmName, DBNull.Value)
+                        Continue For
+                    End If
+                    Dim value As Object = drA.Item(i)                     'データタイプに対応させて
+
+                    Select Case type(i)
+                        Case "DEC", "INT"
+                            ' A non-numeric value is stored as NULL instead of making the INSERT fail.
+                            If IsNumeric(value) Then
+                                cmd.Parameters.AddWithValue(prmName, value)
+                            Else
+                                cmd.Parameters.AddWithValue(prmName, DBNull.Value)
+                            End If
+                        Case "DAT", "TIM"
+                            Dim dt As Date
+                            If Date.TryParse(value.ToString, dt) Then
+                                cmd.Parameters.AddWithValue(prmName, dt)
+                            Else
+                                cmd.Parameters.AddWithValue(prmName, DBNull.Value)
+                            End If
+                        Case "BIN"
+                            ' Binary data is copied as it is; text is converted with the system ANSI code page.
+                            Dim buf() As Byte = If(TypeOf value Is Byte(), DirectCast(value, Byte()) _
+                                    , System.Text.Encoding.Default.GetBytes(value.ToString))
+                            cmd.Parameters.AddWithValue(prmName, buf)
+                        Case Else
+                            cmd.Parameters.AddWithValue(prmName, value)
+                    End Select
+                Next
                 cmd.Transaction = tran              '   トランザクション取込
                 Try
+                    'パラメータ付きINSERTコマンドの実行
                     cmd.ExecuteNonQuery()
-                Catch myException As Exception
-                    ' Closes the source reader and connection, then rolls back and closes the
-                    ' destination before the message is shown.
+                Catch myException As Exception      'エラー発生
                     drA.Close()
                     drA = Nothing
                     cnA.Close()
@@ -294,102 +374,36 @@ Public Class F122_Post3
                     lblMsg.Text = "メッセージ ："
                     Application.DoEvents()
                     Me.Cursor = Cursors.Default
-                    CC.ShowMsg(myException.Message, "EXC")
+                    wmsg = co.ToString & " 番目のデータ転記の操作中にエラーが発生しました。" _
+                            & vbNewLine & vbNewLine & myException.Message
+                    CC.ShowMsg(wmsg, "EXC")
                     btnPost.Enabled = True
                     Exit Sub
                 End Try
-            End Using
-        End If
+                cmd = Nothing
 
-        '   INSERT INTO 転記先テーブル
-        Dim strInsert As String = "INSERT INTO " & CC.ToTable120 & " (" & wField & ") VALUES ("
-        Dim s As String
-        For i As Integer = 0 To cntSlct - 1
-            ' The name must match the one built when the parameters are added below. The colon
-            ' appears only in the SQL text.
-            s = ":p_" & CC.PadLeft0(i.ToString, 3)
-            strInsert &= s & ","
-        Next
-        strInsert = strInsert.Substring(0, strInsert.Length - 1)
-        strInsert &= ")"
-
-        Dim co As Integer = 1
-        ' co is the 1-based row number, used in the error message and the progress step.
-        Do Until drA.Read = False
-            Dim cmd As New OracleCommand(strInsert, cn)
-            '   パラメータ追加
-            Dim prmName As String
-            For i As Integer = 0 To cntSlct - 1
-                ' Same name as in strInsert, without the colon.
-                prmName = "p_" & CC.PadLeft0(i.ToString, 3)
-                ' NULL is passed straight through before any type conversion.
-                If drA.IsDBNull(i) Then         'NULL
-                    cmd.Parameters.AddWithValue(prmName, DBNull.Value)
-                    Continue For
+                '   進捗表示
+                If co Mod dl = 0 Then
+                    lblMsg.Text = "メッセージ ：" & ((co \ dl) * 10).ToString & " ％まで、転記終了"
+                    Application.DoEvents()
                 End If
-                Dim value As Object = drA.Item(i)                     'データタイプに対応させて
+                co += 1
+            Loop
 
-                Select Case type(i)
-                    Case "DEC", "INT"
-                        ' A non-numeric value is stored as NULL instead of making the INSERT fail.
-                        If IsNumeric(value) Then
-                            cmd.Parameters.AddWithValue(prmName, value)
-                        Else
-                            cmd.Parameters.AddWithValue(prmName, DBNull.Value)
-                        End If
-                    Case "DAT", "TIM"
-                        Dim dt As Date
-                        If Date.TryParse(value.ToString, dt) Then
-                            cmd.Parameters.AddWithValue(prmName, dt)
-                        Else
-                            cmd.Parameters.AddWithValue(prmName, DBNull.Value)
-                        End If
-                    Case "BIN"
-                        ' The text is converted with the system ANSI code page.
-                        Dim buf() As Byte = System.Text.Encoding.Default.GetBytes(value.ToString)
-                        cmd.Parameters.AddWithValue(prmName, buf)
-                    Case Else
-                        cmd.Parameters.AddWithValue(prmName, value)
-                End Select
-            Next
-            cmd.Transaction = tran              '   トランザクション取込
-            Try
-                'パラメータ付きINSERTコマンドの実行
-                cmd.ExecuteNonQuery()
-            Catch myException As Exception      'エラー発生
-                drA.Close()
-                drA = Nothing
-                cnA.Close()
-                cnA = Nothing
-                tran.Rollback()                         '   ロールバック
-                cn.Close()
-                cn = Nothing
-                lblMsg.Text = "メッセージ ："
-                Application.DoEvents()
-                Me.Cursor = Cursors.Default
-                wmsg = co.ToString & " 番目のデータ転記の操作中にエラーが発生しました。" _
-                        & vbNewLine & vbNewLine & myException.Message
-                CC.ShowMsg(wmsg, "EXC")
-                btnPost.Enabled = True
-                Exit Sub
-            End Try
-            cmd = Nothing
+            drA.Close()
+            drA = Nothing
+            cnA.Close()
+            cnA = Nothing
 
-            '   進捗表示
-            If co Mod dl = 0 Then
-                lblMsg.Text = "メッセージ ：" & ((co \ dl) * 10).ToString & " ％まで、転記終了"
-                Application.DoEvents()
-            End If
-            co += 1
-        Loop
-
-        drA.Close()
-        drA = Nothing
-        cnA.Close()
-        cnA = Nothing
-
-        '   トランザクション終了
-        tran.Commit()                                   '   コミット()
+            '   トランザクション終了
+            tran.Commit()                                   '   コミット()
+        Catch
+            ' Closes what is still open; closing the destination also rolls back its transaction.
+            If drA IsNot Nothing Then drA.Close()
+            If cnA IsNot Nothing Then cnA.Close()
+            If cn IsNot Nothing Then cn.Close()
+            Throw
+        End Try
         cn.Close()
         cn = Nothing
         lblMsg.Text = "メッセージ ："

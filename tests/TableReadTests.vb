@@ -48,6 +48,8 @@ Public Class TableReadTests
                    sqls.Add(r.txtSQL.Text)
                    r.lbxField.SetItemChecked(2, True) : r.lbxField.SelectedIndex = 2
                    sqls.Add(r.txtSQL.Text)
+                   r.lbxField.SetItemChecked(1, True) : Application.DoEvents()
+                   sqls.Add(r.txtSQL.Text)
                    r.cbxSelect.SelectedIndex = 1
                    sqls.Add(r.txtSQL.Text)
                    r.txtCondition.Text = "WHERE ID = 1"
@@ -60,24 +62,30 @@ Public Class TableReadTests
                    sqls.Add(r.txtSQL.Text)
                    r.Close()
                End Sub)
-        Assert.Equal({"SELECT * FROM ITEM ", "SELECT ""NAME"" FROM ITEM ", "SELECT DISTINCT ""NAME"" FROM ITEM ", _
-                      "SELECT DISTINCT ""NAME"" FROM ITEM WHERE ID = 1", "SELECT ID FROM ITEM", ""}, sqls)
+        Assert.Equal({"SELECT * FROM ITEM ", "SELECT ""NAME"" FROM ITEM ", "SELECT ""ID"",""NAME"" FROM ITEM ", "SELECT DISTINCT ""ID"",""NAME"" FROM ITEM ", _
+                      "SELECT DISTINCT ""ID"",""NAME"" FROM ITEM WHERE ID = 1", "SELECT ID FROM ITEM", ""}, sqls)
         Assert.False(auto)
     End Sub
 
     <Fact>
-    Public Sub ReadRefusesBadSqlAndSaysWhenThereAreNoRows()
+    Public Sub ReadRefusesBadSqlAndSaysWhenThereAreNoRowsOrNoDatabase()
+        Dim enabled As Boolean
         Ui.Run(Sub()
                    Dim r As F110_TableRead = Open()
                    For Each text As String In {"", "UPDATE ITEM SET ID = 9", "SELECT * FROM ITEM; DROP TABLE ITEM", "SELECT * FROM ITEM WHERE ID < 0"}
                        r.txtSQL.Text = text
                        Ui.Click(r, "btnRead")
                    Next
+                   Assert.Equal(3, Db.Rows(Db.Oracle, "SELECT * FROM ITEM").Count)
+                   IO.File.WriteAllText(Db.Oracle, New String("x"c, 200))
+                   Ui.Click(r, "btnRead")
+                   enabled = r.Enabled
                    r.Close()
                End Sub)
         Assert.Equal({"SQL文を入力してください。", "SQL文は「SELECT(select)」から始めてください。", _
-                      "[DROP] を含むSQL文は取り扱えません。", "テーブルデータがありません。"}, Ui.Messages)
-        Assert.Equal(3, Db.Rows(Db.Oracle, "SELECT * FROM ITEM").Count)
+                      "[DROP] を含むSQL文は取り扱えません。", "テーブルデータがありません。"}, Ui.Messages.Take(4))
+        Assert.Contains("not a database", Ui.Messages(4))
+        Assert.True(enabled)
     End Sub
 
     <Fact>
