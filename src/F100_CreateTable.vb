@@ -217,9 +217,8 @@ Public Class F100_CreateTable
     End Sub
     Private Sub grdView_CellEnter(ByVal sender As Object _
             , ByVal e As DataGridViewCellEventArgs) Handles grdView.CellEnter
-        ' Index 1 is clmType in the column order set by AddRange. F4 opens the drop-down as soon
-        ' as the cell is entered, so reordering the columns changes which cell opens.
-        If e.ColumnIndex = 1 Then
+        ' F4 opens the type drop-down as soon as the cell is entered.
+        If e.ColumnIndex = clmType.Index Then
             SendKeys.Send("{F4}") 'OK! Convenience!? Diabolismus!?
         End If
     End Sub
@@ -228,11 +227,10 @@ Public Class F100_CreateTable
             Handles grdView.CellValidating
         'Size入力のcolumnの場合の処理
 
-        If e.ColumnIndex = 2 Then
+        If e.ColumnIndex = clmSize.Index Then
             ' Size validation is skipped when btnBack is the active control, so e.Cancel on a bad
             ' size does not keep the user from leaving.
             If Me.ActiveControl.Name = "btnBack" Then Exit Sub
-            ' Index 2 is clmSize.
             CheckDgvClmSize(e.RowIndex, e) : Exit Sub
         End If
     End Sub
@@ -384,7 +382,6 @@ DONE:
         Dim clmname As String
 
         Try
-            Dim tmpname As String = String.Empty
             Dim sclm As SColumn
 
             For i As Integer = 0 To grdView.Rows.Count - 1
@@ -421,8 +418,8 @@ DONE:
 
                     Else
 
-                        tmpname = clmname : lst.Clear()
-                        CC.ShowMsg("複数個の[" & tmpname & "]列が存在します。", "EXC")
+                        lst.Clear()
+                        CC.ShowMsg("複数個の[" & clmname & "]列が存在します。", "EXC")
                         Return lst
                     End If
                 End If
@@ -574,7 +571,7 @@ DONE:
         Dim vlu As String = CC.NullCheck(e.FormattedValue).Trim
         If vlu.Length = 0 Then Exit Sub
 
-        Dim typ As String = CC.NullCheck(drw.Cells(CLM_TYP).Value).ToString()
+        Dim typ As String = CC.NullCheck(drw.Cells(CLM_TYP).Value)
         Dim mlen As Integer
 
         Dim flg As Boolean, ml As Integer, msg As String
@@ -671,7 +668,7 @@ DONE:
     Private Sub SetItems2DgvComboTypeCell( _
             ByVal vcell As DataGridViewCell)
 
-        Dim cel As New DataGridViewComboBoxCell
+        Dim cel As DataGridViewComboBoxCell
 
         ' vcell must be a combo cell; DirectCast throws for any other cell type.
         cel = DirectCast(vcell, DataGridViewComboBoxCell)
