@@ -67,7 +67,6 @@ Public Class F110_TableRead
             Exit Sub
         End If
 
-        Dim strMsg As String = String.Empty
         Dim dataCount As Integer = 0
 
         ' The form stays disabled through the check and the modal viewer, and is restored at the
@@ -302,7 +301,7 @@ Public Class F110_TableRead
         ''５０００件以上データがある場合は警告
         If 5000 < DataCount Then
             strMsg = "データ数が " & DataCount.ToString & _
-                     "件と多いので、" & "5000".ToString & _
+                     "件と多いので、" & "5000" & _
                      "件に絞って読み出しますが、よろしいですか？"
             ' When this returns True the user declined the 5000 cap. A second True aborts;
             ' otherwise every row is read and vcount keeps the full count. Only the other branch
@@ -328,7 +327,7 @@ Public Class F110_TableRead
     ''' </summary>
     Private Sub FillLbxTable()
 
-        Dim astrTable As New List(Of String)
+        Dim astrTable As List(Of String)
 
         astrTable = CC.GetTableList()
 
@@ -419,7 +418,7 @@ Public Class F110_TableRead
     ''' </summary>
     Private Sub ShowField()
 
-        Dim astrFields As New List(Of String)
+        Dim astrFields As List(Of String)
         Dim strTableName As String
 
         txtCondition.Clear()
