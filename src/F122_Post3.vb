@@ -186,7 +186,7 @@ Public Class F122_Post3
     '   転記処理
     Private Sub Post()
         Dim cntSlct As Integer = CC.CntListSelected
-        Dim dl As Integer
+        Dim progressStep As Integer
 
         '   転記先フィールド名リスト作成
         Dim wField As String = String.Empty
@@ -244,8 +244,8 @@ Public Class F122_Post3
             drA = cmdA.ExecuteReader
             ' Step for the 10% progress messages, rounded up so they stay within 100%: 100 rows gives
             ' 10, 14 rows gives 2, and 0 rows gives 0, which is raised to 1.
-            dl = CInt(Math.Ceiling(_record / 10))
-            If dl < 1 Then dl = 1
+            progressStep = CInt(Math.Ceiling(_record / 10))
+            If progressStep < 1 Then progressStep = 1
 
             '   転記先(Oracle)接続
             cn = New OracleConnection(_cnst)
@@ -383,8 +383,8 @@ Public Class F122_Post3
                 cmd = Nothing
 
                 '   進捗表示
-                If co Mod dl = 0 Then
-                    lblMsg.Text = "メッセージ ：" & ((co \ dl) * 10).ToString & " ％まで、転記終了"
+                If co Mod progressStep = 0 Then
+                    lblMsg.Text = "メッセージ ：" & ((co \ progressStep) * 10).ToString & " ％まで、転記終了"
                     Application.DoEvents()
                 End If
                 co += 1
