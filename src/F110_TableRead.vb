@@ -301,8 +301,7 @@ Public Class F110_TableRead
         ''５０００件以上データがある場合は警告
         If 5000 < DataCount Then
             strMsg = "データ数が " & DataCount.ToString & _
-                     "件と多いので、" & "5000" & _
-                     "件に絞って読み出しますが、よろしいですか？"
+                     "件と多いので、5000件に絞って読み出しますが、よろしいですか？"
             ' When this returns True the user declined the 5000 cap. A second True aborts;
             ' otherwise every row is read and vcount keeps the full count. Only the other branch
             ' caps the count at 5000.
